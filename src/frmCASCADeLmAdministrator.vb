@@ -270,7 +270,7 @@ Friend Class frmCASCADeLmAdministrator
 
     ''' <summary>
     ''' Bit layout: 1 comm, 2 error, 4 service, 8 file, 16 check-in/out, 32 lease in/out, 64
-    ''' time-out. For example, 73 = 1 + 8 + 64 ticks comm, file and time-out.
+    ''' time-out, 128 status. For example, 73 = 1 + 8 + 64 ticks comm, file and time-out.
     ''' </summary>
     Private Sub DisplayLogSettings(pLogSettings As Integer)
         If (pLogSettings And 1) <> 0 Then
@@ -307,6 +307,11 @@ Friend Class frmCASCADeLmAdministrator
             chkLogTimeOutMessages.Checked = True
         Else
             chkLogTimeOutMessages.Checked = False
+        End If
+        If (pLogSettings And 128) <> 0 Then
+            chkLogStatusMessages.Checked = True
+        Else
+            chkLogStatusMessages.Checked = False
         End If
     End Sub
 
@@ -793,7 +798,7 @@ Friend Class frmCASCADeLmAdministrator
 
         Me.ResumeLayout()
     End Sub
-    Private Sub ColumnClick(o As Object, e As ColumnClickEventArgs)
+    Private Sub ColumnClick(o As Object, e As ColumnClickEventArgs) Handles lvwUsers.ColumnClick
         ' Set the ListViewItemSorter property to a new ListViewItemComparer 
         ' object. Setting this property immediately sorts the 
         ' ListView using the ListViewItemComparer object.
