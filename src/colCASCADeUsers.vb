@@ -87,9 +87,13 @@ Public Class colCASCADeUsers
             fs = File.Create(FName)
             Dim rf As New BinaryWriter(fs)
             If Not Save(rf) Then
+                fs.Close()
+                File.Delete(FName)
+                Return ""
             End If
             fs.Close()
-            ' Returns the file name written, or an empty string if an exception occurred.
+            ' Returns the file name written, or an empty string if an exception occurred. A failed
+            ' save deletes the part-written file and returns an empty string too.
             Return FName
 
         Catch ex As Exception

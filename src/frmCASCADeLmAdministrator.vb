@@ -239,7 +239,7 @@ Friend Class frmCASCADeLmAdministrator
         My.Settings.TabLastPage = TabControl1.SelectedIndex
         My.Settings.Save()
     End Sub
-    Private Sub TabControl1_TabIndexChanged(sender As Object, e As EventArgs) Handles TabControl1.TabIndexChanged
+    Private Sub TabControl1_TabIndexChanged(sender As Object, e As EventArgs) Handles TabControl1.SelectedIndexChanged
         If bFormLoaded = False Then
             Return
         End If
@@ -358,11 +358,11 @@ Friend Class frmCASCADeLmAdministrator
                 Return
             End If
             ' The server replies with a numeric setting. A value different from the one sent is
-            ' reported as an error.
+            ' reported as an error, and the boxes show the server's setting.
             iPreviousSetting = CInt(sSetting)
             If Not iPreviousSetting = iSettings Then
                 txtMesg.Text = Now() & " - " & "Error Changing Log Message Settings" & vbCrLf & txtMesg.Text
-                DisplayLogSettings(iSettings)
+                DisplayLogSettings(iPreviousSetting)
             Else
                 'it's worked
             End If
@@ -438,12 +438,13 @@ Friend Class frmCASCADeLmAdministrator
     ''' </summary>
     Private Function SendMessage1(pMessage As String, pMachineName As String, pUserName As String, Optional pParameter As String = "") As String
         Dim ReceivePacket As Byte() = New [Byte](1024) {}
+        Dim s As Socket = Nothing
 
         Try
             Dim ipHost As IPHostEntry = Dns.GetHostEntry(Dns.GetHostName())
             Dim ipInfo As IPHostEntry = Dns.GetHostEntry(txtTcpAddress.Text)
 
-            Dim s As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+            s = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
 
             Dim ipAddress As IPAddress
             ' Tries IPv4 addresses only, waiting up to 5 seconds on each. The first successful
@@ -461,9 +462,12 @@ Friend Class frmCASCADeLmAdministrator
                             s.Close()
                             Throw New SocketException("Failed to Connect to Server at " & remoteEP.ToString)
                         End If
+                        s.EndConnect(connectResult)
                         Exit For
                     Catch ex As Exception
                         Debug.WriteLine(ex.ToString)
+                        s.Close()
+                        s = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
                     End Try
                 End If
             Next ipAddress
@@ -479,13 +483,18 @@ Friend Class frmCASCADeLmAdministrator
 
             Dim bytesSent As Integer = s.Send(SendPacket)
 
-            Dim bytesReceived As Integer = s.Receive(ReceivePacket)
-            Dim Reply As String = Encoding.ASCII.GetString(ReceivePacket, 0, bytesReceived)
+            Dim bytesReceived As Integer
+            Dim Reply As String = ""
+            Do
+                bytesReceived = s.Receive(ReceivePacket)
+                Reply &= Encoding.ASCII.GetString(ReceivePacket, 0, bytesReceived)
+            Loop While bytesReceived > 0
 
             s.Shutdown(SocketShutdown.Both)
             s.Close()
             Return Reply
         Catch ex As Exception
+            If s IsNot Nothing Then s.Close()
             bUserLoadError = True
             txtMesg.Text = Now.ToString & " - " & "Error Sending Message: " & ex.Message & vbCrLf & txtMesg.Text
             Return False
@@ -520,6 +529,7 @@ Friend Class frmCASCADeLmAdministrator
     ''' </summary>
     Private Function SendMessage1(pMessage As String, Optional pParameter As String = "") As String
         Dim ReceivePacket As Byte() = New [Byte](1024) {}
+        Dim s As Socket = Nothing
 
         Try
             Dim ipHost As IPHostEntry = Dns.GetHostEntry(txtTcpAddress.Text)
@@ -542,7 +552,7 @@ Friend Class frmCASCADeLmAdministrator
                 Throw New ApplicationException("Failed to Connect to CASCAD-eLM Server at " & txtTcpAddress.Text & ":" & txtTcpPort.Text)
             End If
 
-            Dim s As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+            s = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
 
             Dim ipAddress As IPAddress
             ' Tries the IPv4 addresses in order. The first one that connects within 2 seconds ends
@@ -560,9 +570,12 @@ Friend Class frmCASCADeLmAdministrator
                             s.Close()
                             Throw New SocketException("Failed to Connect to CASCAD-eLM Server at " & remoteEP.ToString)
                         End If
+                        s.EndConnect(connectResult)
                         Exit For
                     Catch ex As Exception
                         Debug.WriteLine(ex.ToString)
+                        s.Close()
+                        s = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
                     End Try
                 End If
             Next ipAddress
@@ -577,14 +590,19 @@ Friend Class frmCASCADeLmAdministrator
 
             Dim bytesSent As Integer = s.Send(SendPacket)
 
-            ' A single Receive is taken as the whole reply, read into a 1025-byte buffer.
-            Dim bytesReceived As Integer = s.Receive(ReceivePacket)
-            Dim Reply As String = Encoding.ASCII.GetString(ReceivePacket, 0, bytesReceived)
+            ' The reply is read in 1025-byte chunks until the server closes the connection.
+            Dim bytesReceived As Integer
+            Dim Reply As String = ""
+            Do
+                bytesReceived = s.Receive(ReceivePacket)
+                Reply &= Encoding.ASCII.GetString(ReceivePacket, 0, bytesReceived)
+            Loop While bytesReceived > 0
 
             s.Shutdown(SocketShutdown.Both)
             s.Close()
             Return Reply
         Catch ex As Exception
+            If s IsNot Nothing Then s.Close()
             bUserLoadError = True
             txtMesg.Text = Now.ToString & " - " & "Error Sending Message: " & ex.Message & vbCrLf & txtMesg.Text
             Return False
@@ -609,12 +627,16 @@ Friend Class frmCASCADeLmAdministrator
 
     ''' <summary>
     ''' An empty reply is reported as "No Users Found" and returns False, so the list shown before
-    ''' stays on screen.
+    ''' stays on screen. A failed send ("False") has been reported by SendMessage1 and returns False
+    ''' the same way.
     ''' </summary>
     Private Function GetCASCADeLMUsers() As Boolean
         Try
 
             Dim sUsers As String = SendMessage1("GETCURRENTUSERS")
+            If sUsers = "False" Then
+                Return False
+            End If
             If sUsers <> "" Then
                 LoadUsers(sUsers)
                 bUserLoadError = False

@@ -29,6 +29,16 @@ Public Class ServerJobsTests
         Return frmCASCADeLmAdministratorTests.OpenForm("127.0.0.1", server.Port.ToString)
     End Function
 
+    ''' <summary>
+    ''' A loopback port that nothing listens on.
+    ''' </summary>
+    Private Shared Function ClosedPort() As String
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        ClosedPort = CType(listener.LocalEndpoint, Net.IPEndPoint).Port.ToString
+        listener.Stop()
+    End Function
+
     Private Shared Function Ask(server As StandIn, command As String, Optional parameter As String = "") As String
         Return server.Reply(command & "##test##test##" & If(parameter = "", "", parameter & "##") & "<EOF>")
     End Function
@@ -81,6 +91,17 @@ Public Class ServerJobsTests
                          form.lvwUsers.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(cell) cell.Text))
             Assert.Equal({"PC-CHARLIE", "mia", CDate("2026-12-03 11:45").ToString, "None", "No", "N/A", "Checked Out"},
                          form.lvwUsers.Items(1).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(cell) cell.Text))
+
+            ' A server that can't be reached leaves the list as it was.
+            form.txtTcpPort.Text = ClosedPort()
+            Click(form, form.btnRefreshUsers)
+            Assert.Equal({"PC-BRAVO", "PC-CHARLIE"}, Rows(form, 0))
+
+            ' A reply of many users, longer than one read, lists them all.
+            form.txtTcpPort.Text = StartServer(String.Join(vbLf, Enumerable.Range(10, 40).Select(
+                Function(i) "PC-" & i & "##user" & i & "##2026-12-01 09:30##2026-12-14 08:00##Checked Out##False##"))).Port.ToString
+            Click(form, form.btnRefreshUsers)
+            Assert.Equal(40, form.lvwUsers.Items.Count)
 
             form.txtTcpPort.Text = StartServer().Port.ToString
             Click(form, form.btnRefreshUsers)
@@ -169,11 +190,7 @@ Public Class ServerJobsTests
 
     <Fact>
     Public Sub WithNoServerTheErrorsAreReportedAndTheWindowGoesOnWorking()
-        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim closedPort As String = CType(listener.LocalEndpoint, Net.IPEndPoint).Port.ToString
-        listener.Stop()
-        Using form As frmCASCADeLmAdministrator = frmCASCADeLmAdministratorTests.OpenForm("127.0.0.1", closedPort)
+        Using form As frmCASCADeLmAdministrator = frmCASCADeLmAdministratorTests.OpenForm("127.0.0.1", ClosedPort())
             Assert.Contains("Error Sending Message", form.txtMesg.Text)
             form.btnClearMessages.PerformClick()
             Click(form, form.btnUpdateMaxLeaseDays)

@@ -34,6 +34,11 @@ Public Class colCASCADeUsersTests
         Assert.Equal(users.ToString, fromFile.ToString)
         System.IO.File.Delete(file)
 
+        ' A user that fails to save fails the file, and no part-written file is left.
+        users.Add(New cCASCADeUser With {.ComputerName = "PC4", .UserName = Nothing})
+        Assert.Equal("", users.SaveCASCADeUsersToFile(file))
+        Assert.False(System.IO.File.Exists(file))
+
         ' An empty collection writes a zero count, and a truncated stream fails to load.
         stream = New MemoryStream
         Assert.True(New colCASCADeUsers().Save(New BinaryWriter(stream)))
