@@ -843,7 +843,7 @@ Friend Class frmCASCADeLmAdministrator
 
     End Sub
 
-    Private Sub AuthenticatedLicenseInstallForm_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub frmCASCADeLmAdministrator_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         ' Leaves room for the close button plus a 40-pixel margin.
         txtMesg.Width = Me.Width - btnClose.Width - 40
 
