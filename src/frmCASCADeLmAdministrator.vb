@@ -456,7 +456,7 @@ Friend Class frmCASCADeLmAdministrator
 
                     Try
                         Dim connectResult As IAsyncResult = s.BeginConnect(remoteEP, Nothing, Nothing)
-                        Dim success As Boolean = connectResult.AsyncWaitHandle.WaitOne(5000, True)
+                        Dim success As Boolean = connectResult.AsyncWaitHandle.WaitOne(THREAD_WAIT, True)
                         If Not success Then
                             'timeout
                             s.Close()
