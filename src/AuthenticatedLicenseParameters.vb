@@ -85,9 +85,7 @@ Friend Class AuthenticatedLicenseParameters
                 Case "EncryptedLicenseParameters"
                     MyBase.Read(reader)
                 Case Else
-                    Dim errorMessage As String
-                    errorMessage = "Unexpected XML Element: {0}"
-                    Throw New System.Security.XmlSyntaxException(String.Format(errorMessage, reader.Name))
+                    Throw New System.Security.XmlSyntaxException(String.Format("Unexpected XML Element: {0}", reader.Name))
             End Select
         Loop
         reader.ReadEndElement()

@@ -62,9 +62,7 @@ Friend Class EncryptedLicenseParameters
                 Case "TextEncoding"
                     _textEncoding = reader.ReadElementString()
                 Case Else
-                    Dim errorMessage As String
-                    errorMessage = "Unexpected XML Element: {0}"
-                    Throw New System.Security.XmlSyntaxException(String.Format(errorMessage, reader.Name))
+                    Throw New System.Security.XmlSyntaxException(String.Format("Unexpected XML Element: {0}", reader.Name))
             End Select
         Loop
         reader.ReadEndElement()

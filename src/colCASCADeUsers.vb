@@ -163,8 +163,7 @@ Public Class colCASCADeUsers
         Get
             Try
                 ' An index out of range returns Nothing instead of throwing.
-                Dim ThisCASCADeUser As cCASCADeUser = mCASCADeUserList.Item(pZeroIndex)
-                Return ThisCASCADeUser
+                Return mCASCADeUserList.Item(pZeroIndex)
 
             Catch Ex As Exception
                 Return Nothing

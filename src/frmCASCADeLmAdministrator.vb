@@ -415,7 +415,7 @@ Friend Class frmCASCADeLmAdministrator
         Try
             ' NumericUpDown.Value is a Decimal. With the default of no decimal places it holds
             ' whole days.
-            maxdays = CInt(nudMaxLeaseDays.Value.ToString)
+            maxdays = CInt(nudMaxLeaseDays.Value)
             sResult = SendMessage1("UPDATEMAXLEASEDAYS", maxdays.ToString)
             If sResult = "" Or sResult = "LeaseMaxUpdateFailed" Or sResult = "False" Then
                 bUserLoadError = True
@@ -481,7 +481,7 @@ Friend Class frmCASCADeLmAdministrator
             ' Same framing as the other overload: "CMD##machine##user[##param]##<EOF>".
             Dim SendPacket As Byte() = Encoding.ASCII.GetBytes(pMessage & "##" & pMachineName & "##" & pUserName & message)
 
-            Dim bytesSent As Integer = s.Send(SendPacket)
+            s.Send(SendPacket)
 
             Dim bytesReceived As Integer
             Dim Reply As String = ""
@@ -533,7 +533,7 @@ Friend Class frmCASCADeLmAdministrator
 
         Try
             Dim ipHost As IPHostEntry = Dns.GetHostEntry(txtTcpAddress.Text)
-            Dim ipInfo As IPHostEntry = GetReverseDNS(txtTcpAddress.Text, 2000)
+            Dim ipInfo As IPHostEntry
             Dim sIPAddress() As String = txtTcpAddress.Text.Split("."c)
 
             If (sIPAddress.Count > 0) Then
@@ -588,7 +588,7 @@ Friend Class frmCASCADeLmAdministrator
 
             Dim SendPacket As Byte() = Encoding.ASCII.GetBytes(pMessage & "##" & mMachineName & "##" & mUserName & message)
 
-            Dim bytesSent As Integer = s.Send(SendPacket)
+            s.Send(SendPacket)
 
             ' The reply is read in 1025-byte chunks until the server closes the connection.
             Dim bytesReceived As Integer
@@ -853,10 +853,8 @@ Friend Class frmCASCADeLmAdministrator
     Private Sub btnForceCheckin_Click(sender As Object, e As EventArgs) Handles btnForceCheckin.Click
         Dim iChecked As Integer = lvwUsers.CheckedItems.Count
         If (iChecked > 0) Then
-            ' MsgBoxResult.Yes and DialogResult.Yes share the value 6, so the cast keeps the
-            ' answer.
-            Dim iResponse As DialogResult = CType(MsgBox("Force the " & iChecked.ToString & " checked users to check-in their license?", vbQuestion + vbYesNo), DialogResult)
-            If iResponse = Windows.Forms.DialogResult.Yes Then
+            Dim iResponse As MsgBoxResult = MsgBox("Force the " & iChecked.ToString & " checked users to check-in their license?", vbQuestion + vbYesNo)
+            If iResponse = MsgBoxResult.Yes Then
                 Call CheckInSelectedUsers()
                 ' Reloads the list so users that were checked in no longer appear.
                 If GetCASCADeLMUsers() = True Then
