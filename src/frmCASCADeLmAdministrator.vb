@@ -224,7 +224,7 @@ Friend Class frmCASCADeLmAdministrator
     Private Sub closeButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
         Me.Close()
     End Sub
-#Region " CalcExpire "
+#Region " License Parameters "
     'License Parameter string
     Private Const LICENSE_PARAMETERS As String = "<AuthenticatedLicenseParameters>  <EncryptedLicenseParameters>    <ProductName>CASCAD-e License Manager V1</ProductName>    <RSAKeyValue>      <Modulus>YOUR_LICENSE_RSA_MODULUS</Modulus>      <Exponent>AQAB</Exponent>    </RSAKeyValue>    <DesignSignature>YOUR_DESIGN_SIGNATURE</DesignSignature>    <RuntimeSignature>YOUR_RUNTIME_SIGNATURE</RuntimeSignature>    <KeyStrength>10</KeyStrength>    <TextEncoding>Base32</TextEncoding>  </EncryptedLicenseParameters>  <AuthenticationServerURL>http://authenticate.licenseserver.example/Authenticate/AuthenticationService.asmx</AuthenticationServerURL>  <ServerRSAKeyValue>    <Modulus>YOUR_SERVER_RSA_MODULUS</Modulus>    <Exponent>AQAB</Exponent>  </ServerRSAKeyValue></AuthenticatedLicenseParameters>"
 
