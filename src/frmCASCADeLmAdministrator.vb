@@ -459,7 +459,6 @@ Friend Class frmCASCADeLmAdministrator
                         Dim success As Boolean = connectResult.AsyncWaitHandle.WaitOne(THREAD_WAIT, True)
                         If Not success Then
                             'timeout
-                            s.Close()
                             Throw New SocketException("Failed to Connect to Server at " & remoteEP.ToString)
                         End If
                         s.EndConnect(connectResult)
@@ -567,7 +566,6 @@ Friend Class frmCASCADeLmAdministrator
                         Dim success As Boolean = connectResult.AsyncWaitHandle.WaitOne(2000, True)
                         If Not success Then
                             'timeout
-                            s.Close()
                             Throw New SocketException("Failed to Connect to CASCAD-eLM Server at " & remoteEP.ToString)
                         End If
                         s.EndConnect(connectResult)
