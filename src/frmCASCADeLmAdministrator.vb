@@ -243,8 +243,6 @@ Friend Class frmCASCADeLmAdministrator
         If bFormLoaded = False Then
             Return
         End If
-        My.Settings.TabLastPage = TabControl1.SelectedIndex
-        My.Settings.Save()
         If TabControl1.SelectedIndex = 0 Then
             Refresh()
         ElseIf TabControl1.SelectedIndex = 2 Then
